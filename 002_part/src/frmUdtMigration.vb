@@ -1,0 +1,156 @@
+Imports System.ComponentModel
+Imports System.Data.OleDb
+Imports SAPbobsCOM
+
+
+Public Class frmUdtMigration
+
+    Dim oData As importUdtVO
+
+    Private Sub frmUdtMigration_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        LoadUDTs()
+    End Sub
+
+    Private Sub LoadUDTs()
+        Try
+            Dim loader As New dataLoaders
+            Dim dt As DataTable = loader.LoadUdts()
+
+            cmbUdt.DataSource = dt
+            cmbUdt.DisplayMember = "TableName"
+
+        Catch ex As Exception
+            LogAndShowError("LoadUDTs", ex)
+        End Try
+    End Sub
+
+    Private Sub btnFindFile_Click(sender As Object, e As EventArgs) Handles btnFindFile.Click
+        Try
+            If ListV.Items.Count > 0 AndAlso MsgBox("List will be cleared. Continue?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Open file") = MsgBoxResult.No Then
+                Exit Sub
+            End If
+
+            ' The list is cleared even if the file dialog is then cancelled.
+            ListV.Items.Clear()
+            OpenExcelFiles.ShowDialog()
+
+        Catch ex As Exception
+            LogAndShowError("btnFindFile_Click", ex)
+        End Try
+    End Sub
+
+    Private Sub OpenExcelFiles_FileOk(sender As Object, e As CancelEventArgs) Handles OpenExcelFiles.FileOk
+        Try
+            txtFile.Text = OpenExcelFiles.FileName
+
+            LoadSheets()
+        Catch ex As Exception
+            LogAndShowError("OpenExcelFiles_FileOk", ex)
+        End Try
+    End Sub
+
+    Private Sub LoadSheets()
+
+    End Sub
+
+    Private Sub btnAddData_Click(sender As Object, e As EventArgs) Handles btnAddData.Click
+        AddItem()
+    End Sub
+
+    Private Sub AddItem()
+        Try
+            Dim lvItem As New ListViewItem
+
+            lvItem.Text = txtFile.Text
+            lvItem.SubItems.Add((cmbSheetName.SelectedItem(2)).ToString)
+            lvItem.SubItems.Add(cmbUdt.SelectedItem(0))
+
+            ListV.Items.Add(lvItem)
+        Catch ex As Exception
+            LogAndShowError("AddItem", ex)
+        End Try
+    End Sub
+
+    Private Sub btnProcess_Click(sender As Object, e As EventArgs) Handles btnProcess.Click
+        DoMigrate()
+    End Sub
+
+    Private Sub DoMigrate()
+
+    End Sub
+
+
+    Private Sub ProcessUdtMigration(pData As importUdtVO)
+        Dim oTables As SAPbobsCOM.UserTable = Nothing
+        Dim iRow As Integer
+        Dim iCol As Integer
+
+        Try
+            ' The same user table object is filled and added once per row.
+            oTables = oCompany.UserTables.Item(pData.TableName)
+
+            For iRow = 0 To pData.Data.Rows.Count - 1
+                ''Add fields
+                For iCol = 0 To pData.Data.Columns.Count - 1
+                    ' Columns whose name starts with "#" are never written to the table.
+                    If pData.Data.Columns(iCol).ColumnName.Substring(0, 1) <> "#" Then
+                        'System field or ignore
+                        'Add field
+                        If Not IsDBNull(pData.Data.Rows(iRow).Item(iCol)) Then
+                            ' CODE and NAME match in any letter case and set the record's key
+                            ' fields. Every other column must match a user field name exactly.
+                            Select Case pData.Data.Columns(iCol).ColumnName.ToUpper
+                                Case "CODE"
+                                    oTables.Code = pData.Data.Rows(iRow).Item(iCol)
+                                Case "NAME"
+                                    oTables.Name = pData.Data.Rows(iRow).Item(iCol)
+                                Case Else
+                                    oTables.UserFields.Fields.Item(pData.Data.Columns(iCol).ColumnName).Value = pData.Data.Rows(iRow).Item(iCol)
+
+                            End Select
+                        Else
+                            'Handle null values
+                            LogData("Null value detected in excel. Col: " & pData.Data.Columns(iCol).ColumnName & "Row: " & iRow)
+                        End If
+                    End If
+                Next
+
+                ' Add returns 0 on success, so any nonzero result counts as True here and marks a
+                ' failure. The last error code and description are read straight after it, before
+                ' another call can replace them.
+                If oTables.Add Then
+                    'errors
+                    Dim msg As String = "Error adding to UDT " & pData.TableName & ". Error: " & oCompany.GetLastErrorCode & "-" & oCompany.GetLastErrorDescription
+                    LogData(msg)
+                    StatusBar_SetMessage(msg, MsgType.MsgError, 5000)
+
+                    ' iRow is the row index in the display form, so both must keep the same row
+                    ' order.
+                    pData.frmDisplay.SetRowStatus(iRow, frmDisplayExcelData.RowStatus.Failed, oCompany.GetLastErrorCode & "-" & oCompany.GetLastErrorDescription)
+                Else
+                    pData.frmDisplay.SetRowStatus(iRow, frmDisplayExcelData.RowStatus.Success, "Ok")
+
+                End If
+            Next
+
+        Catch ex As Exception
+            ' An exception stops the remaining rows. iRow shows where it stopped.
+            LogAndShowError("Error. " & ex.Message & ". Row " & iRow, ex)
+
+        Finally
+            ' This runs in Finally so the COM object is released even after an exception.
+            Util_ReleaseObject(oTables)
+
+        End Try
+    End Sub
+
+
+    Private Sub ListV_KeyDown(sender As Object, e As KeyEventArgs) Handles ListV.KeyDown
+        If e.KeyCode = Keys.Delete Then
+            If ListV.SelectedItems.Count > 0 Then
+                ' MultiSelect is off, so at most one item is selected.
+                ListV.Items.Remove(ListV.SelectedItems(0))
+            End If
+        End If
+    End Sub
+End Class

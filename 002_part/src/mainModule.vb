@@ -1,0 +1,124 @@
+Imports SAPbobsCOM
+Imports System.Windows.Forms
+Imports System.Timers
+
+Module mainModule
+    Public oCompany As SAPbobsCOM.Company = New SAPbobsCOM.Company()
+    Public oCmpSrv As CompanyService
+    Public oMainForm As mainForm
+    Friend WithEvents TimerStatus As New System.Timers.Timer
+
+
+    Public Enum MsgType
+        MsgError = 0
+        MsgInfo = 1
+        MsgOK = 2
+    End Enum
+
+    ''' <summary>
+    ''' Keeps exactly one of the login and logout menu items enabled, matching the connection state.
+    ''' </summary>
+    Public Sub CheckCompanyStatus()
+        If mainModule.oCompany.Connected Then
+            mainForm.mnLogin.Enabled = False
+            mainForm.mnLogOut.Enabled = True
+            mainForm.statusCompany.Text = "Connected to " & oCompany.CompanyName
+        Else
+            mainForm.mnLogin.Enabled = True
+            mainForm.mnLogOut.Enabled = False
+            mainForm.statusCompany.Text = "Not connected to a company"
+        End If
+    End Sub
+
+    Public Function CheckCompanyIsConnected() As Boolean
+        If mainModule.oCompany.Connected = False Then
+            StatusBar_SetMessage("Not connected to a company", MsgType.MsgError)
+            Return False
+        Else
+            Return True
+        End If
+    End Function
+
+    ''' <summary>
+    ''' The status text also carries the stack trace, and the log entry is written under pSource.
+    ''' </summary>
+    Public Sub LogAndShowError(ByVal pSource As String, ByVal pException As Exception)
+        Try
+            StatusBar_SetMessage(pSource & ". " & pException.Message & ". " & pException.StackTrace, MsgType.MsgError)
+            Log.LogError(pSource, pException)
+        Catch eex As Exception
+            Log.LogError("LogAndShowError", eex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' pTime is in milliseconds; the default 5000 shows a message for five seconds. A newer message
+    ''' replaces the text and colour of an older one and restarts the countdown.
+    ''' </summary>
+    Public Sub StatusBar_SetMessage(ByVal pText As String, ByVal pType As MsgType, Optional ByVal pTime As Integer = 5000)
+        Try
+            SyncLock New Object
+                With oMainForm
+                    Select Case pType
+                        Case MsgType.MsgInfo
+                            .lblstatus.BackColor = Drawing.Color.FromArgb(159, 177, 203)
+                        Case MsgType.MsgError
+                            .lblstatus.BackColor = Drawing.Color.Orange
+                        Case MsgType.MsgOK
+                            .lblstatus.BackColor = Drawing.Color.FromArgb(127, 182, 123)
+                    End Select
+                    .lblstatus.Text = pText
+                    .lblstatus.Visible = True
+
+                    TimerStatus.Interval = pTime
+
+                    TimerStatus.Start()
+                End With
+            End SyncLock
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Private Sub TimerStatus_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles TimerStatus.Elapsed
+        Try
+            With oMainForm
+                .lblstatus.Text = ""
+                .lblstatus.Visible = False
+                .lblstatus.BackColor = Drawing.Color.Transparent
+
+                ' Text was cleared just above, so this always stops the timer: every message is
+                ' shown once and then hidden.
+                If .lblstatus.Text = "" Then
+                    TimerStatus.Stop()
+                End If
+            End With
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Obj is ByRef, so the caller's variable is set to Nothing as well. Objects that are not COM
+    ''' objects are only cleared, and every call forces a garbage collection.
+    ''' </summary>
+    Public Sub Util_ReleaseObject(ByRef Obj As Object)
+        If Not Obj Is Nothing Then
+            Try
+                If System.Runtime.InteropServices.Marshal.IsComObject(Obj) = True Then
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(Obj)
+                End If
+            Catch ex As Exception
+            End Try
+
+            Try
+                If Not Obj Is Nothing Then
+                    Obj = Nothing
+                End If
+            Catch ex As Exception
+            End Try
+            System.GC.Collect()
+        End If
+    End Sub
+
+End Module
