@@ -47,9 +47,9 @@ Public Class dataLoaders
             Log.LogError("LoadUdos", ex)
             Return mDt
         Finally
-            ' Runs on success and on failure, so the recordset's COM reference is released either
-            ' way.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
+            ' Runs on success and on failure, so the recordset is released either way; only a COM
+            ' object has a reference to release.
+            Util_ReleaseObject(rs)
         End Try
     End Function
 
@@ -95,7 +95,7 @@ Public Class dataLoaders
             Log.LogError("LoadUdoChildTables", ex)
             Return mDt
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
+            Util_ReleaseObject(rs)
         End Try
     End Function
 
@@ -147,7 +147,7 @@ Public Class dataLoaders
             Log.LogError("LoadTableData", ex)
             Return mDt
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
+            Util_ReleaseObject(rs)
         End Try
     End Function
 
@@ -190,7 +190,7 @@ Public Class dataLoaders
             Log.LogError("LoadUdts", ex)
             Return mDt
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
+            Util_ReleaseObject(rs)
         End Try
     End Function
 

@@ -9,6 +9,11 @@ Module mainModule
     Friend WithEvents TimerStatus As New System.Timers.Timer
 
 
+    Public Sub Main()
+        oMainForm = mainForm
+        Application.Run(oMainForm)
+    End Sub
+
     Public Enum MsgType
         MsgError = 0
         MsgInfo = 1

@@ -1,0 +1,16 @@
+-- The demo company for the DI API stand-in: sqlite3 DEMO.db < DEMO.sql
+CREATE TABLE CompanyInfo (CompanyName TEXT);
+INSERT INTO CompanyInfo VALUES ('Demo Company');
+
+CREATE TABLE OUTB (TableName TEXT PRIMARY KEY, Descr TEXT, ObjectType INTEGER);
+INSERT INTO OUTB VALUES ('DEMO_UDT', 'Demo table', 0), ('DEMO_HEAD', 'Demo object', 1), ('DEMO_LINES', 'Demo object lines', 1);
+
+CREATE TABLE OUDO (Code TEXT PRIMARY KEY, Name TEXT, TableName TEXT);
+INSERT INTO OUDO VALUES ('DEMO_UDO', 'Demo object', 'DEMO_HEAD');
+
+CREATE TABLE UDO1 (Code TEXT, SonNum INTEGER, TableName TEXT, PRIMARY KEY (Code, SonNum));
+INSERT INTO UDO1 VALUES ('DEMO_UDO', 1, 'DEMO_LINES');
+
+CREATE TABLE "@DEMO_UDT" (Code TEXT PRIMARY KEY, Name TEXT, U_Color TEXT, U_Size INTEGER);
+CREATE TABLE "@DEMO_HEAD" (Code TEXT PRIMARY KEY, Name TEXT, U_Color TEXT, U_Size INTEGER);
+CREATE TABLE "@DEMO_LINES" (Code TEXT, LineId INTEGER, U_Color TEXT, U_Size INTEGER, PRIMARY KEY (Code, LineId));
