@@ -49,7 +49,7 @@ Public Class frmUdoMigration
 
 
     Private Sub LoadSheets()
-
+        LoadExcelSheets(txtFile.Text, cmbSheetName)
     End Sub
 
     Private Sub btnAddData_Click(sender As Object, e As EventArgs) Handles btnAddData.Click

@@ -50,7 +50,7 @@ Public Class frmUdtMigration
     End Sub
 
     Private Sub LoadSheets()
-
+        LoadExcelSheets(txtFile.Text, cmbSheetName)
     End Sub
 
     Private Sub btnAddData_Click(sender As Object, e As EventArgs) Handles btnAddData.Click

@@ -104,6 +104,29 @@ Module mainModule
     End Sub
 
     ''' <summary>
+    ''' Excel8 for an .xls workbook, Excel12 for any other.
+    ''' </summary>
+    Public Function GetExcelVersion(ByVal pFile As String) As ExcelConnStrings.ExcelVer
+        If pFile.ToLower.EndsWith(".xls") Then Return ExcelConnStrings.ExcelVer.Excel8
+        Return ExcelConnStrings.ExcelVer.Excel12
+    End Function
+
+    ''' <summary>
+    ''' Fills pCombo with the workbook's sheets, showing TABLE_NAME (column 2), the sheet's name
+    ''' without the trailing "$". A failed read shows its message in the status bar.
+    ''' </summary>
+    Public Sub LoadExcelSheets(ByVal pFile As String, ByVal pCombo As ComboBox)
+        Dim oResult As LoadExcelObject = New Loaders().GetExcelSheets(GetExcelVersion(pFile), pFile, True)
+
+        If Not oResult.Result Then
+            StatusBar_SetMessage(oResult.ResultMessage, MsgType.MsgError, 5000)
+            Exit Sub
+        End If
+        pCombo.DataSource = oResult.Data
+        pCombo.DisplayMember = "TABLE_NAME"
+    End Sub
+
+    ''' <summary>
     ''' Obj is ByRef, so the caller's variable is set to Nothing as well. Objects that are not COM
     ''' objects are only cleared, and every call forces a garbage collection.
     ''' </summary>

@@ -1,0 +1,44 @@
+Imports Lorsavel
+
+Public Class ExcelTests
+
+    <Fact>
+    Public Sub ReadsTheSheetsAndASheetOfAWorkbook()
+        Dim vSheets = New Loaders().GetExcelSheets(ExcelConnStrings.ExcelVer.Excel12, "demo.xlsx", True)
+        Assert.True(vSheets.Result, vSheets.ResultMessage)
+        Assert.Equal({"UDT", "UDT2", "Head", "Lines"}, vSheets.Data.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(2))))
+
+        Dim vSheet = New Loaders().LoadExcel(ExcelConnStrings.ExcelVer.Excel12, "demo.xlsx", "UDT")
+        Assert.True(vSheet.Result, vSheet.ResultMessage)
+        Assert.Equal({"Code", "Name", "U_Color", "U_Size", "#Note"}, vSheet.Data.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+        Assert.Equal(2, vSheet.Data.Rows.Count)
+        Assert.Equal("A2", vSheet.Data.Rows(1)("Code"))
+        Assert.True(IsDBNull(vSheet.Data.Rows(1)("U_Color")))
+    End Sub
+
+    <Fact>
+    Public Sub AMissingFileOrSheetFails()
+        Assert.Equal("File doesn't exists", New Loaders().GetExcelSheets(ExcelConnStrings.ExcelVer.Excel12, "none.xlsx").ResultMessage)
+        Assert.Equal("File doesn't exists", New Loaders().LoadExcel(ExcelConnStrings.ExcelVer.Excel12, "none.xlsx", "UDT").ResultMessage)
+
+        Dim vSheet = New Loaders().LoadExcel(ExcelConnStrings.ExcelVer.Excel12, "demo.xlsx", "Nothere")
+        Assert.False(vSheet.Result)
+        Assert.Contains("Nothere", vSheet.ResultMessage)
+    End Sub
+
+    <Fact>
+    Public Sub PickingAWorkbookFillsTheSheetList()
+        Dim vFolder As String = NewDemoCompany()
+        RunApp(Sub()
+                   Connect(vFolder, "DEMO")
+                   oMainForm.mnUdtAdd.PerformClick()
+                   Dim vForm = Child(Of frmUdtMigration)()
+                   PickFile(vForm.OpenExcelFiles, "demo.xlsx")
+                   Assert.Equal(4, vForm.cmbSheetName.Items.Count)
+
+                   vForm.btnAddData.PerformClick()
+                   Dim vRow As ListViewItem = vForm.ListV.Items(0)
+                   Assert.Equal({vForm.txtFile.Text, "UDT", "DEMO_UDT"}, vRow.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(i) i.Text))
+               End Sub)
+    End Sub
+End Class
