@@ -116,8 +116,39 @@ Public Class frmUdoMigration
         DoMigrate()
     End Sub
 
+    ''' <summary>
+    ''' The queued row that is not a child table is the main sheet; the others become its Childs.
+    ''' Nothing is migrated when a sheet can't be read.
+    ''' </summary>
     Private Sub DoMigrate()
+        Dim oChilds As New List(Of udoChildVo)
 
+        Try
+            oData = New importUdoVO
+            For Each oItem As ListViewItem In ListV.Items
+                If oItem.SubItems(ColIsChildTable.Index).Text = "False" Then
+                    oData.UDOCode = oItem.SubItems(ColToUDO.Index).Text
+                    oData.FileName = oItem.Text
+                    oData.SheetName = oItem.SubItems(ColFromSheet.Index).Text
+                    If Not LoadSheetData(oData) Then Exit Sub
+                Else
+                    Dim oChild As New udoChildVo
+                    oChild.ChildTable = oItem.SubItems(ColChildTableName.Index).Text
+                    oChild.FileName = oItem.Text
+                    oChild.SheetName = oItem.SubItems(ColFromSheet.Index).Text
+                    If Not LoadSheetData(oChild) Then Exit Sub
+                    oChilds.Add(oChild)
+                End If
+            Next
+            ' An empty queue has no main sheet to migrate.
+            If oData.Data Is Nothing Then Exit Sub
+
+            oData.Childs = oChilds.ToArray()
+            ShowSheetData(oData)
+            ProcessUdoMigration(oData)
+        Catch ex As Exception
+            LogAndShowError("DoMigrate", ex)
+        End Try
     End Sub
 
     Private Sub ProcessUdoMigration(ByVal pData As importUdoVO)

@@ -75,8 +75,26 @@ Public Class frmUdtMigration
         DoMigrate()
     End Sub
 
+    ''' <summary>
+    ''' Each queued sheet is shown in its own window and added to its table; a sheet that can't be
+    ''' read is skipped.
+    ''' </summary>
     Private Sub DoMigrate()
+        Try
+            For Each oItem As ListViewItem In ListV.Items
+                oData = New importUdtVO
+                oData.FileName = oItem.Text
+                oData.SheetName = oItem.SubItems(ColFromSheet.Index).Text
+                oData.TableName = oItem.SubItems(ColToTable.Index).Text
 
+                If LoadSheetData(oData) Then
+                    ShowSheetData(oData)
+                    ProcessUdtMigration(oData)
+                End If
+            Next
+        Catch ex As Exception
+            LogAndShowError("DoMigrate", ex)
+        End Try
     End Sub
 
 

@@ -127,6 +127,32 @@ Module mainModule
     End Sub
 
     ''' <summary>
+    ''' Reads the sheet pSheet.SheetName of the workbook pSheet.FileName into pSheet.Data. A failed
+    ''' read shows its message in the status bar and returns False.
+    ''' </summary>
+    Public Function LoadSheetData(ByVal pSheet As basicSheet) As Boolean
+        Dim oResult As LoadExcelObject = New Loaders().LoadExcel(GetExcelVersion(pSheet.FileName), pSheet.FileName, pSheet.SheetName)
+
+        If Not oResult.Result Then
+            StatusBar_SetMessage(oResult.ResultMessage, MsgType.MsgError, 5000)
+            Return False
+        End If
+        pSheet.Data = oResult.Data
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Shows pSheet.Data in a new "Excel data" window inside the main window, kept as
+    ''' pSheet.frmDisplay. The window is shown first, so its grid has the rows that SetRowStatus colours.
+    ''' </summary>
+    Public Sub ShowSheetData(ByVal pSheet As basicSheet)
+        pSheet.frmDisplay = New frmDisplayExcelData
+        pSheet.frmDisplay.MdiParent = oMainForm
+        pSheet.frmDisplay.Show()
+        pSheet.frmDisplay.SetDataSource(pSheet.Data)
+    End Sub
+
+    ''' <summary>
     ''' Obj is ByRef, so the caller's variable is set to Nothing as well. Objects that are not COM
     ''' objects are only cleared, and every call forces a garbage collection.
     ''' </summary>
