@@ -77,12 +77,14 @@ Public Class GeneralService
         Dim vCode As Object = pData.GetProperty("Code")
         Using vTransaction = oCompany.Connection.BeginTransaction()
             If pUpdate Then
+                Dim vSets = pData.Values.Keys.Select(Function(k, i) Company.Quote(k) & "=@p" & i)
+                oCompany.Command("UPDATE " & Company.Quote("@" & oMainTable) & " SET " & String.Join(",", vSets) & " WHERE Code=@p" & pData.Values.Count, pData.Values.Values.Concat({vCode}).ToArray()).ExecuteNonQuery()
                 For Each vTable As String In oChildTables
                     oCompany.Command("DELETE FROM " & Company.Quote("@" & vTable) & " WHERE Code=@p0", vCode).ExecuteNonQuery()
                 Next
-                oCompany.Command("DELETE FROM " & Company.Quote("@" & oMainTable) & " WHERE Code=@p0", vCode).ExecuteNonQuery()
+            Else
+                oCompany.Insert("@" & oMainTable, pData.Values)
             End If
-            oCompany.Insert("@" & oMainTable, pData.Values)
             For Each vChild In pData.Children
                 Dim vLineId As Integer = vChild.Value.Lines.Select(Function(l) CInt(l.GetProperty("LineId"))).DefaultIfEmpty(0).Max()
                 For Each vLine As GeneralData In vChild.Value.Lines
