@@ -9,6 +9,9 @@ Module mainModule
     Friend WithEvents TimerStatus As New System.Timers.Timer
 
 
+    ''' <summary>
+    ''' oMainForm is the default instance mainForm, the one CheckCompanyStatus works on.
+    ''' </summary>
     Public Sub Main()
         oMainForm = mainForm
         Application.Run(oMainForm)

@@ -39,6 +39,11 @@ Public Class ExcelTests
                    vForm.btnAddData.PerformClick()
                    Dim vRow As ListViewItem = vForm.ListV.Items(0)
                    Assert.Equal({vForm.txtFile.Text, "UDT", "DEMO_UDT"}, vRow.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(i) i.Text))
+
+                   ' The Delete key takes the selected row off the queue.
+                   vRow.Selected = True
+                   GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(vForm.ListV, {New KeyEventArgs(Keys.Delete)})
+                   Assert.Equal(0, vForm.ListV.Items.Count)
                End Sub)
     End Sub
 End Class

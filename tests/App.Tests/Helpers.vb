@@ -62,6 +62,15 @@ Module Helpers
     End Function
 
     ''' <summary>
+    ''' Selects the grid's first row alone and presses the delete button.
+    ''' </summary>
+    Public Sub DeleteFirstRow(ByVal pGrid As DataGridView, ByVal pDelete As Button)
+        pGrid.ClearSelection()
+        pGrid.Rows(0).Selected = True
+        pDelete.PerformClick()
+    End Sub
+
+    ''' <summary>
     ''' Picks a workbook as the file dialog does when the user presses OK.
     ''' </summary>
     Public Sub PickFile(ByVal pDialog As OpenFileDialog, ByVal pFile As String)

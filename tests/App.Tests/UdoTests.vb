@@ -47,6 +47,13 @@ Public Class UdoTests
                    Assert.Equal({"Ok", "Ok"}, vGrid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("--Result--").Value)))
                    Assert.Equal({"H1", "H2"}, Records())
                    Assert.Equal({"H1/1/Red/1", "H1/2/Blue/2", "H2/1/Green/3"}, Lines())
+
+                   ' Migrated again, both records exist: each row is marked failed and nothing is added.
+                   Migrate()
+                   vGrid = Child(Of frmDisplayExcelData)().dataGV
+                   Assert.Contains("UNIQUE", CStr(vGrid.Rows(1).Cells("--Result--").Value))
+                   Assert.Equal(Drawing.Color.OrangeRed, vGrid.Rows(1).Cells(0).Style.BackColor)
+                   Assert.Equal(3, Lines().Length)
                End Sub)
     End Sub
 
@@ -78,17 +85,13 @@ Public Class UdoTests
                    vForm.cmbChildTable.SelectedIndex = 1
                    vForm.btnLoadData.PerformClick()
                    Assert.Equal(3, vForm.dgv.Rows.Count)
-                   vForm.dgv.ClearSelection()
-                   vForm.dgv.Rows(0).Selected = True
-                   vForm.btnDeleteSelected.PerformClick()
+                   DeleteFirstRow(vForm.dgv, vForm.btnDeleteSelected)
                    Assert.Equal({"H1/2/Blue/2", "H2/1/Green/3"}, Lines())
                    Assert.Equal({"H1", "H2"}, Records())
 
                    vForm.cmbChildTable.SelectedIndex = 0
                    vForm.btnLoadData.PerformClick()
-                   vForm.dgv.ClearSelection()
-                   vForm.dgv.Rows(0).Selected = True
-                   vForm.btnDeleteSelected.PerformClick()
+                   DeleteFirstRow(vForm.dgv, vForm.btnDeleteSelected)
                    Assert.Equal({"H2"}, vForm.dgv.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Code").Value)))
                    Assert.Equal({"H2/1/Green/3"}, Lines())
                End Sub)

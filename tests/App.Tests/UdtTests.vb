@@ -61,9 +61,7 @@ Public Class UdtTests
                    vForm.btnLoadData.PerformClick()
                    Assert.Equal(2, vForm.dgv.Rows.Count)
 
-                   vForm.dgv.ClearSelection()
-                   vForm.dgv.Rows(0).Selected = True
-                   vForm.btnDeleteSelected.PerformClick()
+                   DeleteFirstRow(vForm.dgv, vForm.btnDeleteSelected)
                    Assert.Equal({"A2"}, vForm.dgv.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Code").Value)))
                    Assert.Equal({"A2"}, Codes())
                End Sub)
