@@ -64,10 +64,14 @@ Public Class GeneralService
     End Function
 
     Public Sub Delete(ByVal pParams As GeneralDataParams)
-        For Each vTable As String In oChildTables
-            oCompany.Command("DELETE FROM " & Company.Quote("@" & vTable) & " WHERE Code=@p0", pParams.GetProperty("Code")).ExecuteNonQuery()
-        Next
+        DeleteLines(pParams.GetProperty("Code"))
         oCompany.Command("DELETE FROM " & Company.Quote("@" & oMainTable) & " WHERE Code=@p0", pParams.GetProperty("Code")).ExecuteNonQuery()
+    End Sub
+
+    Private Sub DeleteLines(ByVal pCode As Object)
+        For Each vTable As String In oChildTables
+            oCompany.Command("DELETE FROM " & Company.Quote("@" & vTable) & " WHERE Code=@p0", pCode).ExecuteNonQuery()
+        Next
     End Sub
 
     ''' <summary>
@@ -79,9 +83,7 @@ Public Class GeneralService
             If pUpdate Then
                 Dim vSets = pData.Values.Keys.Select(Function(k, i) Company.Quote(k) & "=@p" & i)
                 oCompany.Command("UPDATE " & Company.Quote("@" & oMainTable) & " SET " & String.Join(",", vSets) & " WHERE Code=@p" & pData.Values.Count, pData.Values.Values.Concat({vCode}).ToArray()).ExecuteNonQuery()
-                For Each vTable As String In oChildTables
-                    oCompany.Command("DELETE FROM " & Company.Quote("@" & vTable) & " WHERE Code=@p0", vCode).ExecuteNonQuery()
-                Next
+                DeleteLines(vCode)
             Else
                 oCompany.Insert("@" & oMainTable, pData.Values)
             End If
