@@ -16,9 +16,11 @@ namespace System.Data.OleDb
             vFile = Regex.Match(pConnectionString, "Data Source=([^;]*)").Groups[1].Value;
         }
 
+        /// <summary>
+        /// The workbook is read by GetSchema and Fill, each of which throws for a file that isn't one.
+        /// </summary>
         public void Open()
         {
-            Read(null);
         }
 
         public void Close()
