@@ -145,7 +145,7 @@ namespace Lorsavel
             LoadExcelObject vResult = new LoadExcelObject();
             string vConnectionString;
 
-            OleDbConnection vConnection;
+            OleDbConnection vConnection = null;
 
             try
             {
@@ -189,6 +189,7 @@ namespace Lorsavel
             }
             finally
             {
+                if (vConnection != null) vConnection.Close();
                 vConnection = null;
             }
         }

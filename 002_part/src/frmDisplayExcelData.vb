@@ -5,11 +5,12 @@ Public Class frmDisplayExcelData
     End Enum
     Private oDataSource As DataTable
     ''' <summary>
-    ''' pRow is the grid row index, in the order of the table given to SetDataSource; a bad index is
-    ''' logged, not thrown.
+    ''' pRow is the row index in the table given to SetDataSource; the grid row that shows that table
+    ''' row is marked, even after the grid is sorted. A bad index is logged, not thrown.
     ''' </summary>
     Public Sub SetRowStatus(pRow As Integer, pRowStatus As RowStatus, pMessage As String)
         Try
+            pRow = oDataSource.DefaultView.Cast(Of DataRowView).ToList.FindIndex(Function(v) v.Row Is oDataSource.Rows(pRow))
             dataGV.Rows(pRow).Cells("--Result--").Value = pMessage
             For iField As Integer = 0 To dataGV.ColumnCount - 1
                 Select Case pRowStatus

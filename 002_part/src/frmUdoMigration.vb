@@ -282,7 +282,8 @@ Public Class frmUdoMigration
             cmbChildTable.DataSource = oCombo
             cmbChildTable.DisplayMember = "TableName"
         Catch ex As Exception
-            Log.LogError("LoadData", ex)
+            cmbChildTable.DataSource = Nothing
+            LogAndShowError("LoadData", ex)
         End Try
 
     End Sub

@@ -25,6 +25,7 @@ Public Class frmUdoViewDelete
             Dim oDt As DataTable = oDtl.LoadUdoChildTables(cmbUdo.SelectedItem(0))
             cmbChildTable.DataSource = oDt : cmbChildTable.DisplayMember = "TableName" : cmbChildTable.ValueMember = "DBTableName"
         Catch ex As Exception
+            cmbChildTable.DataSource = Nothing
             LogAndShowError("LoadData", ex)
         End Try
     End Sub

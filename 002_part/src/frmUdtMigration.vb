@@ -104,10 +104,10 @@ Public Class frmUdtMigration
         Dim iCol As Integer
 
         Try
-            ' The same user table object is filled and added once per row.
-            oTables = oCompany.UserTables.Item(pData.TableName)
-
+            ' A fresh user table object is filled and added for every row, so an empty cell does not
+            ' keep the previous row's value.
             For iRow = 0 To pData.Data.Rows.Count - 1
+                oTables = oCompany.UserTables.Item(pData.TableName)
                 ''Add fields
                 For iCol = 0 To pData.Data.Columns.Count - 1
                     ' Columns whose name starts with "#" are never written to the table.
@@ -142,8 +142,7 @@ Public Class frmUdtMigration
                     LogData(msg)
                     StatusBar_SetMessage(msg, MsgType.MsgError, 5000)
 
-                    ' iRow is the row index in the display form, so both must keep the same row
-                    ' order.
+                    ' iRow is the row index in the sheet's table that the display form was given.
                     pData.frmDisplay.SetRowStatus(iRow, frmDisplayExcelData.RowStatus.Failed, oCompany.GetLastErrorCode & "-" & oCompany.GetLastErrorDescription)
                 Else
                     pData.frmDisplay.SetRowStatus(iRow, frmDisplayExcelData.RowStatus.Success, "Ok")

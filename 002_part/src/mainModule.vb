@@ -10,10 +10,12 @@ Module mainModule
 
 
     ''' <summary>
-    ''' oMainForm is the default instance mainForm, the one CheckCompanyStatus works on.
+    ''' oMainForm is the default instance mainForm, the one CheckCompanyStatus works on. The status
+    ''' timer raises Elapsed on its thread, where the status label lives.
     ''' </summary>
     Public Sub Main()
         oMainForm = mainForm
+        TimerStatus.SynchronizingObject = oMainForm
         Application.Run(oMainForm)
     End Sub
 

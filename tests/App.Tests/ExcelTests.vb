@@ -27,6 +27,24 @@ Public Class ExcelTests
     End Sub
 
     <Fact>
+    Public Sub ASortedGridMarksTheRowOfTheSheet()
+        RunApp(Sub()
+                   Dim vSheet As New basicSheet With {.Data = New DataTable()}
+                   vSheet.Data.Columns.Add("Code")
+                   vSheet.Data.Rows.Add("A1")
+                   vSheet.Data.Rows.Add("A2")
+                   ShowSheetData(vSheet)
+                   Dim vGrid As DataGridView = vSheet.frmDisplay.dataGV
+                   vGrid.Sort(vGrid.Columns("Code"), ComponentModel.ListSortDirection.Descending)
+
+                   vSheet.frmDisplay.SetRowStatus(0, frmDisplayExcelData.RowStatus.Failed, "Error")
+                   Dim vRow = vGrid.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells("Code").Value) = "A1")
+                   Assert.Equal("Error", vRow.Cells("--Result--").Value)
+                   Assert.Equal(Drawing.Color.OrangeRed, vRow.Cells(0).Style.BackColor)
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub PickingAWorkbookFillsTheSheetList()
         Dim vFolder As String = NewDemoCompany()
         RunApp(Sub()

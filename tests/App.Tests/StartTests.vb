@@ -57,6 +57,24 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub AStatusMessageIsHiddenOnTheWindowThread()
+        RunApp(Sub()
+                   Dim vThread As Integer = -1
+                   Dim vElapsed As Timers.ElapsedEventHandler = Sub() vThread = Threading.Thread.CurrentThread.ManagedThreadId
+                   AddHandler TimerStatus.Elapsed, vElapsed
+                   StatusBar_SetMessage("Shown", MsgType.MsgInfo, 50)
+                   Dim vEnd As Date = Date.Now.AddSeconds(5)
+                   While vThread = -1 AndAlso Date.Now < vEnd
+                       Application.DoEvents()
+                   End While
+                   RemoveHandler TimerStatus.Elapsed, vElapsed
+
+                   Assert.Equal(Threading.Thread.CurrentThread.ManagedThreadId, vThread)
+                   Assert.False(oMainForm.lblstatus.Visible)
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub CloseAllClosesTheChildWindows()
         RunApp(Sub()
                    oMainForm.mnLogin.PerformClick()

@@ -37,6 +37,8 @@ Public Class UdtTests
                    Assert.Equal({"A1", "A2", "A3"}, Codes())
                    Dim vRows = New dataLoaders().LoadTableData("DEMO_UDT").Rows
                    Assert.Equal({"Red one", "Red", "1"}, {vRows(0)("Name"), vRows(0)("U_Color"), vRows(0)("U_Size")})
+                   ' A2's empty U_Color cell leaves the field empty, not holding A1's "Red".
+                   Assert.Equal("", vRows(1)("U_Color").ToString())
                End Sub)
     End Sub
 
