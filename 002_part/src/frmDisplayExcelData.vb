@@ -6,11 +6,12 @@ Public Class frmDisplayExcelData
     Private oDataSource As DataTable
     ''' <summary>
     ''' pRow is the row index in the table given to SetDataSource; the grid row that shows that table
-    ''' row is marked, even after the grid is sorted. A bad index is logged, not thrown.
+    ''' row is marked, even after the grid is sorted (it is looked up only then, as an unsorted grid
+    ''' keeps the table's order). A bad index is logged, not thrown.
     ''' </summary>
     Public Sub SetRowStatus(pRow As Integer, pRowStatus As RowStatus, pMessage As String)
         Try
-            pRow = oDataSource.DefaultView.Cast(Of DataRowView).ToList.FindIndex(Function(v) v.Row Is oDataSource.Rows(pRow))
+            If oDataSource.DefaultView.Sort <> "" Then pRow = oDataSource.DefaultView.Cast(Of DataRowView).ToList.FindIndex(Function(v) v.Row Is oDataSource.Rows(pRow))
             dataGV.Rows(pRow).Cells("--Result--").Value = pMessage
             For iField As Integer = 0 To dataGV.ColumnCount - 1
                 Select Case pRowStatus
