@@ -5,13 +5,13 @@ Public Class frmUdoViewDelete
     ''' </summary>
     Dim oSelectedUDO As String = "" : Dim oSelectedChild As String = ""
 
-    Private Sub frmUdoMigration_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmUdoViewDelete_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         LoadUDOs()
     End Sub
     Private Sub LoadUDOs()
         Try
-            Dim oDtl As New dataLoaders
-            Dim oDt As DataTable = oDtl.LoadUdos()
+            Dim oDataLoader As New dataLoaders
+            Dim oDt As DataTable = oDataLoader.LoadUdos()
             cmbUdo.DataSource = oDt : cmbUdo.DisplayMember = "Code"
         Catch ex As Exception
             LogAndShowError("LoadUDOs", ex)
@@ -21,8 +21,8 @@ Public Class frmUdoViewDelete
     Private Sub cmbUdo_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cmbUdo.SelectedIndexChanged
         Try
             If cmbUdo.SelectedIndex < 0 Then Exit Sub
-            Dim oDtl As New dataLoaders
-            Dim oDt As DataTable = oDtl.LoadUdoChildTables(cmbUdo.SelectedItem(0))
+            Dim oDataLoader As New dataLoaders
+            Dim oDt As DataTable = oDataLoader.LoadUdoChildTables(cmbUdo.SelectedItem(0))
             cmbChildTable.DataSource = oDt : cmbChildTable.DisplayMember = "TableName" : cmbChildTable.ValueMember = "DBTableName"
         Catch ex As Exception
             cmbChildTable.DataSource = Nothing
@@ -36,12 +36,11 @@ Public Class frmUdoViewDelete
 
     Private Sub LoadData()
         Try
-            Dim oDtl As New dataLoaders
+            Dim oDataLoader As New dataLoaders
             ' SelectedItem(0) reads the first column of the bound row.
             oSelectedUDO = cmbUdo.SelectedItem(0) : oSelectedChild = cmbChildTable.SelectedItem(0)
             If oSelectedChild = "" And oSelectedUDO = "" Then StatusBar_SetMessage("Load an UDO table", MsgType.MsgError, 5000) : Exit Sub
-            Dim oTable = CStr(cmbChildTable.SelectedValue)
-            dgv.DataSource = oDtl.LoadTableData(oTable)
+            dgv.DataSource = oDataLoader.LoadTableData(cmbChildTable.SelectedValue)
         Catch ex As Exception
             LogAndShowError("LoadData", ex)
         End Try
@@ -72,11 +71,11 @@ Public Class frmUdoViewDelete
             Dim oParams As SAPbobsCOM.GeneralDataParams
             oCmpSrv = oCompany.GetCompanyService() : oService = oCmpSrv.GetGeneralService(oSelectedUDO)
             oParams = oService.GetDataInterface(SAPbobsCOM.GeneralServiceDataInterfaces.gsGeneralDataParams)
-            Dim oVnum As Integer
+            Dim iRow As Integer
             ' Each selected row is deleted by its Code; an error stops the loop and earlier
             ' deletes stay done.
-            For oVnum = 0 To dgv.SelectedRows.Count - 1
-                oParams.SetProperty("Code", dgv.SelectedRows(oVnum).Cells("Code").Value)
+            For iRow = 0 To dgv.SelectedRows.Count - 1
+                oParams.SetProperty("Code", dgv.SelectedRows(iRow).Cells("Code").Value)
                 oService.Delete(oParams)
             Next
 
@@ -93,17 +92,17 @@ Public Class frmUdoViewDelete
         Try
             oService = oCmpSrv.GetGeneralService(oSelectedUDO)
             oParams = oService.GetDataInterface(SAPbobsCOM.GeneralServiceDataInterfaces.gsGeneralDataParams)
-            Dim oVnum, oRnum As Integer
+            Dim iRow, iLine As Integer
             'Delete the selected child lines
-            For oVnum = 0 To dgv.SelectedRows.Count - 1
-                oParams.SetProperty("Code", dgv.SelectedRows(oVnum).Cells("Code").Value)
+            For iRow = 0 To dgv.SelectedRows.Count - 1
+                oParams.SetProperty("Code", dgv.SelectedRows(iRow).Cells("Code").Value)
                 oGeneralData = oService.GetByParams(oParams)
                 oChildren = oGeneralData.Child(oSelectedChild)
                 ' Exit For after Remove is needed: the upper bound was fixed before removal, so
                 ' going on would index past the shrunk collection.
-                For oRnum = 0 To oChildren.Count - 1
-                    If oChildren.Item(oRnum).GetProperty("LineId") = CInt(dgv.SelectedRows(oVnum).Cells("LineId").Value) Then
-                        oChildren.Remove(oRnum)
+                For iLine = 0 To oChildren.Count - 1
+                    If oChildren.Item(iLine).GetProperty("LineId") = CInt(dgv.SelectedRows(iRow).Cells("LineId").Value) Then
+                        oChildren.Remove(iLine)
                         Exit For
                     End If
                 Next

@@ -2,7 +2,7 @@ Public Class frmUdtViewDelete
 
     Private oSelectedUDT As String = ""
 
-    Private Sub frmUdoMigration_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmUdtViewDelete_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         LoadUDTs()
     End Sub
 
