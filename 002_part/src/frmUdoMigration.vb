@@ -12,10 +12,10 @@ Public Class frmUdoMigration
     Private Sub LoadData()
         Try
             Dim oDataLoader As New dataLoaders
-            Dim oCombo As DataTable
+            Dim oDataSource As DataTable
 
-            oCombo = oDataLoader.LoadUdos
-            cmbUdo.DataSource = oCombo
+            oDataSource = oDataLoader.LoadUdos
+            cmbUdo.DataSource = oDataSource
             cmbUdo.DisplayMember = "Code"
         Catch ex As Exception
             LogAndShowError("LoadData", ex)
@@ -276,10 +276,10 @@ Public Class frmUdoMigration
             If cmbUdo.SelectedIndex < 0 Then Exit Sub
 
             Dim oDataLoader As New dataLoaders
-            Dim oCombo As DataTable
+            Dim oDataSource As DataTable
 
-            oCombo = oDataLoader.LoadUdoChildTables(cmbUdo.SelectedItem(0))
-            cmbChildTable.DataSource = oCombo
+            oDataSource = oDataLoader.LoadUdoChildTables(cmbUdo.SelectedItem(0))
+            cmbChildTable.DataSource = oDataSource
             cmbChildTable.DisplayMember = "TableName"
         Catch ex As Exception
             cmbChildTable.DataSource = Nothing

@@ -62,7 +62,7 @@ Public Class frmUdtMigration
             Dim lvItem As New ListViewItem
 
             lvItem.Text = txtFile.Text
-            lvItem.SubItems.Add((cmbSheetName.SelectedItem(2)).ToString)
+            lvItem.SubItems.Add(cmbSheetName.SelectedItem(2).ToString)
             lvItem.SubItems.Add(cmbUdt.SelectedItem(0))
 
             ListV.Items.Add(lvItem)
@@ -99,7 +99,7 @@ Public Class frmUdtMigration
 
 
     Private Sub ProcessUdtMigration(pData As importUdtVO)
-        Dim oTables As SAPbobsCOM.UserTable = Nothing
+        Dim oUserTable As SAPbobsCOM.UserTable = Nothing
         Dim iRow As Integer
         Dim iCol As Integer
 
@@ -107,7 +107,7 @@ Public Class frmUdtMigration
             ' A fresh user table object is filled and added for every row, so an empty cell does not
             ' keep the previous row's value.
             For iRow = 0 To pData.Data.Rows.Count - 1
-                oTables = oCompany.UserTables.Item(pData.TableName)
+                oUserTable = oCompany.UserTables.Item(pData.TableName)
                 ''Add fields
                 For iCol = 0 To pData.Data.Columns.Count - 1
                     ' Columns whose name starts with "#" are never written to the table.
@@ -119,11 +119,11 @@ Public Class frmUdtMigration
                             ' fields. Every other column must match a user field name exactly.
                             Select Case pData.Data.Columns(iCol).ColumnName.ToUpper
                                 Case "CODE"
-                                    oTables.Code = pData.Data.Rows(iRow).Item(iCol)
+                                    oUserTable.Code = pData.Data.Rows(iRow).Item(iCol)
                                 Case "NAME"
-                                    oTables.Name = pData.Data.Rows(iRow).Item(iCol)
+                                    oUserTable.Name = pData.Data.Rows(iRow).Item(iCol)
                                 Case Else
-                                    oTables.UserFields.Fields.Item(pData.Data.Columns(iCol).ColumnName).Value = pData.Data.Rows(iRow).Item(iCol)
+                                    oUserTable.UserFields.Fields.Item(pData.Data.Columns(iCol).ColumnName).Value = pData.Data.Rows(iRow).Item(iCol)
 
                             End Select
                         Else
@@ -136,7 +136,7 @@ Public Class frmUdtMigration
                 ' Add returns 0 on success, so any nonzero result counts as True here and marks a
                 ' failure. The last error code and description are read straight after it, before
                 ' another call can replace them.
-                If oTables.Add Then
+                If oUserTable.Add Then
                     'errors
                     Dim msg As String = "Error adding to UDT " & pData.TableName & ". Error: " & oCompany.GetLastErrorCode & "-" & oCompany.GetLastErrorDescription
                     LogData(msg)
@@ -156,7 +156,7 @@ Public Class frmUdtMigration
 
         Finally
             ' This runs in Finally so the COM object is released even after an exception.
-            Util_ReleaseObject(oTables)
+            Util_ReleaseObject(oUserTable)
 
         End Try
     End Sub
