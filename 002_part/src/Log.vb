@@ -15,7 +15,7 @@ Public Class Log
             Dim vEvent As String
             ' One line per error: EXCEPTION and the local time, then the caller, exception source,
             ' message and stack trace, separated by tabs.
-            vEvent = "EXCEPTION " & "" & " " & Now & "" & vbTab & "" & pSource & "" & vbTab & "" & pEx.Source & "" & vbTab & "" & pEx.Message & "" & vbTab & "" & pEx.StackTrace & ""
+            vEvent = "EXCEPTION  " & Now & vbTab & pSource & vbTab & pEx.Source & vbTab & pEx.Message & vbTab & pEx.StackTrace
             mLogStreamWriter.WriteLine(vEvent)
             mLogStreamWriter.Close()
         Catch ex As Exception
@@ -29,7 +29,7 @@ Public Class Log
             mLogStreamWriter = New StreamWriter(Application.StartupPath & "\Log.txt", True)
             Dim vEvent As String
 
-            vEvent = "" & Now & "" & vbTab & "" & pData & ""
+            vEvent = Now & vbTab & pData
 
             mLogStreamWriter.WriteLine(vEvent)
             mLogStreamWriter.Close()
