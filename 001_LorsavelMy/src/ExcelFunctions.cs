@@ -98,13 +98,13 @@ namespace Lorsavel
                     vCommand.CommandText = "SELECT * FROM [" + (pSheet ?? "").Replace("]", "") + "$]";
                     vCommand.Connection = vConnection;
 
-                    OleDbDataAdapter vOleDbDataAdapater = new OleDbDataAdapter();
+                    OleDbDataAdapter vOleDbDataAdapter = new OleDbDataAdapter();
 
-                    vOleDbDataAdapater.SelectCommand = vCommand;
+                    vOleDbDataAdapter.SelectCommand = vCommand;
 
                     vDataSet = new DataSet();
 
-                    vOleDbDataAdapater.Fill(vDataSet, "Data");
+                    vOleDbDataAdapter.Fill(vDataSet, "Data");
 
                     vResult.Data = vDataSet.Tables[0];
 
